@@ -30,11 +30,11 @@ Public Class CPWDownload
             End If
         End If
         Try
-            My.Computer.Network.DownloadFile("http://headsoft.com.au/download/cpwizard/CPWizardSetup.exe", sCommandLineArgs(1) & "\CPWizardSetup.exe")
+            My.Computer.Network.DownloadFile(My.Settings.MainDownloadUrl, sCommandLineArgs(1) & "\CPWizardSetup.exe")
         Catch ex As Exception
             MsgBox("Error downloading file from Headsoft site. Click OK to continue to try backup site. Error message: " & ex.Message)
             Try
-                My.Computer.Network.DownloadFile("https://backup-mirror.example/PublicCloud/Software/ArchivedDownloads/CPWizardSetup.exe", sCommandLineArgs(1) & "\CPWizardSetup.exe")
+                My.Computer.Network.DownloadFile(My.Settings.BackupDownloadUrl, sCommandLineArgs(1) & "\CPWizardSetup.exe")
             Catch exb As Exception
                 MsgBox("Error downloading backup download. Out of luck. Try manual download. Error message: " & exb.Message)
             End Try

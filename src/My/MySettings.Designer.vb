@@ -43,5 +43,34 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://headsoft.com.au/download/cpwizard/CPWizardSetup.exe")>  _
+        Public ReadOnly Property MainDownloadUrl() As String
+            Get
+                Return CType(Me("MainDownloadUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://backup-mirror.example/PublicCloud/Software/ArchivedDownloads/CPWizardSetup.exe")>  _
+        Public ReadOnly Property BackupDownloadUrl() As String
+            Get
+                Return CType(Me("BackupDownloadUrl"),String)
+            End Get
+        End Property
     End Class
+End Namespace
+
+Namespace My
+    
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module MySettingsProperty
+        
+        Friend ReadOnly Property Settings() As Global.CPWDownload.My.MySettings
+            Get
+                Return Global.CPWDownload.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
