@@ -52,9 +52,10 @@ Public Class DownloadTests
     'Starts the program on the folder, clicks the named button of its message box, if any, and waits for its end.
     Private Sub Run(Optional button As String = Nothing)
         Using program = Start("mono", """" & Path.Combine(Here, "CPWDownload.exe") & """ " & Folder)
-            If button IsNot Nothing Then Start("timeout", "30 xdotool search --sync --name ^" & button & "$ mousemove --window %1 5 5 click 1").WaitForExit()
+            Dim click = If(button Is Nothing, Nothing, Start("timeout", "30 xdotool search --sync --name ^" & button & "$ mousemove --window %1 5 5 click 1"))
             If Not program.WaitForExit(60000) Then program.Kill()
             Assert.True(program.HasExited AndAlso program.ExitCode = 0, "the program did not end")
+            If click IsNot Nothing Then click.WaitForExit() : Assert.Equal(0, click.ExitCode)
         End Using
     End Sub
 
@@ -66,5 +67,21 @@ Public Class DownloadTests
     Public Sub DownloadsFromMainSiteIntoEmptyFolder()
         Run()
         Assert.Equal(Served(MainFile), File.ReadAllBytes(Download))
+    End Sub
+
+    <Fact>
+    Public Sub AsksBeforeReplacingAnExistingDownload()
+        File.WriteAllText(Download, "the test's own")
+        Run("No")
+        Assert.Equal("the test's own", File.ReadAllText(Download))
+        Run("Yes")
+        Assert.Equal(Served(MainFile), File.ReadAllBytes(Download))
+    End Sub
+
+    <Fact>
+    Public Sub FallsBackToBackupSiteWhenMainSiteFails()
+        Point("missing", BackupFile)
+        Run("OK")
+        Assert.Equal(Served(BackupFile), File.ReadAllBytes(Download))
     End Sub
 End Class
