@@ -11,7 +11,8 @@ Public Class CPWDownload
         BackgroundWorker1.RunWorkerAsync()
     End Sub
 
-    Private Sub BWFinished() Handles BackgroundWorker1.RunWorkerCompleted
+    Private Sub BWFinished(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+        If e.Error IsNot Nothing Then MsgBox("Error downloading file. Error message: " & e.Error.Message)
         Debug.WriteLine("DONE!")
         Me.Close()
     End Sub
@@ -19,11 +20,15 @@ Public Class CPWDownload
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Dim sCommandLineArgs() As String
         sCommandLineArgs = System.Environment.GetCommandLineArgs()
+        If sCommandLineArgs.Length < 2 Then
+            MsgBox("No download folder given. Start the program with the download folder on its command line.")
+            Return
+        End If
         If My.Computer.FileSystem.FileExists(sCommandLineArgs(1) & "\CPWizardSetup.exe") Then
             Dim choice As String
             choice = MsgBox("CPWizard Install file already exists in download folder. Do you wish to re-download it? Click 'No' to use the existing download", MsgBoxStyle.YesNo, "CPWizard download Error.")
             If choice = MsgBoxResult.No Then
-                Me.Close()
+                Me.Invoke(New Action(AddressOf Me.Close))
                 Return
             ElseIf choice = MsgBoxResult.Yes Then
                 File.Delete(sCommandLineArgs(1) & "\CPWizardSetup.exe")
@@ -39,6 +44,6 @@ Public Class CPWDownload
                 MsgBox("Error downloading backup download. Out of luck. Try manual download. Error message: " & exb.Message)
             End Try
         End Try
-        Me.Close()
+        Me.Invoke(New Action(AddressOf Me.Close))
     End Sub
 End Class
