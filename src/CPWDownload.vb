@@ -1,7 +1,7 @@
 Imports System.IO
 
 Public Class CPWDownload
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub CPWDownload_Load(sender As Object, e As EventArgs) Handles Me.Load
         Me.Show()
         Me.BringToFront()
         Me.Refresh()
