@@ -25,7 +25,7 @@ Public Class CPWDownload
             Return
         End If
         If My.Computer.FileSystem.FileExists(sCommandLineArgs(1) & "\CPWizardSetup.exe") Then
-            Dim choice As String
+            Dim choice As MsgBoxResult
             choice = MsgBox("CPWizard Install file already exists in download folder. Do you wish to re-download it? Click 'No' to use the existing download", MsgBoxStyle.YesNo, "CPWizard download Error.")
             If choice = MsgBoxResult.No Then
                 Me.Invoke(New Action(AddressOf Me.Close))
